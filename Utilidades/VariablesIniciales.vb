@@ -1,0 +1,2 @@
+Public Class VariablesIniciales
+End Class

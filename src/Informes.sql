@@ -1,0 +1,1 @@
+CREATE TABLE listadostemporal (list1 TEXT, list2 TEXT);

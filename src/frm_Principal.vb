@@ -224,7 +224,7 @@ Public Class frm_Principal
         ' The help file name is the title lowercased without spaces: "Restaurar Copia" looks for
         ' "restaurarcopia.html".
         If File.Exists(Application.StartupPath + "\ayudas\" + LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html") Then
-            Process.Start(Application.StartupPath + "\ayudas\" + LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html")
+            Process.Start(IO.Path.Combine(Application.StartupPath, "ayudas", LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html"))
         End If
     End Sub
 
@@ -375,7 +375,7 @@ Public Class frm_Principal
             If Not IsDBNull(rsEmpleados.Item("imagen")) Then
                 If rsEmpleados.Item("imagen").ToString.Length > 0 Then
                     If File.Exists(Application.StartupPath + "\fotos\" & rsEmpleados.Item("imagen")) Then
-                        objPanel_Empleado.ImagenPictureBox = Image.FromFile(Application.StartupPath + "\fotos\" & rsEmpleados.Item("imagen"))
+                        objPanel_Empleado.ImagenPictureBox = Image.FromFile(IO.Path.Combine(Application.StartupPath, "fotos", rsEmpleados.Item("imagen")))
                     End If
                 End If
             End If

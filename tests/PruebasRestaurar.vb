@@ -1,0 +1,89 @@
+Imports System.IO.Compression
+Imports Mono.Data.Sqlite
+Imports PanelTactil
+
+Public Class PruebasRestaurar
+
+    ''' <summary>Opens the form with one employee picked and its password typed, the password panel shown.</summary>
+    Private Function Identificarse(ByVal clave As String) As Form
+        Preparar({"empleados", 1, "Ana", "Pérez", Nothing, Nothing, "", "secreta", False})
+        Dim f = Abrir()
+        Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+        Assert.False(Buscar(Of Panel)(f, "frInfo").Visible)
+        Assert.True(Buscar(Of Panel)(f, "frPidePassword").Visible)
+        Assert.Equal(Buscar(Of Panel)(f, "frInfo").Location, Buscar(Of Panel)(f, "frPidePassword").Location)
+        Todos(Of Button)(Todos(Of ObjetoPanel)(f).Single()).Single().PerformClick()
+        Assert.Equal("Ana Pérez", Buscar(Of Label)(f, "lblNomUsuario").Text)
+        Buscar(Of TextBox)(f, "txtClave").Text = clave
+        Return f
+    End Function
+
+    Private Function Empleados() As String
+        Using c As New SqliteConnection("Data Source=" & Ruta(Principal))
+            c.Open()
+            Return String.Join(",", New SqliteCommand("select nombre from empleados", c).ExecuteScalar())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Restaura_la_copia_elegida_y_guarda_la_anterior()
+        Preparar({"empleados", 9, "Restaurado", "", Nothing, Nothing, "", "", False})
+        Dim zip = Ruta("copia.zip")
+        File.Delete(zip)
+        Using archivo As New ZipArchive(File.Create(zip), ZipArchiveMode.Create)
+            For Each entrada In {Principal, "../fuera.txt"}
+                Dim datos = If(entrada = Principal, File.ReadAllBytes(Ruta(Principal)), {CByte(120)})
+                Using w = archivo.CreateEntry(entrada).Open()
+                    w.Write(datos, 0, datos.Length)
+                End Using
+            Next
+        End Using
+        Dim f = Identificarse("secreta")
+        Responder(Sub(dialogo)
+                      Todos(Of ComboBox)(dialogo).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = zip
+                      Responder(Sub(mensaje) Pulsar(mensaje, "OK"))
+                      Pulsar(dialogo, "Open")
+                  End Sub)
+        Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+        Assert.True(f.IsDisposed)
+        Assert.Equal("Restaurado", Empleados())
+        Assert.True(File.Exists(Ruta("BaseRestaurarCopiaSeguridad_anterior.accdb")))
+        Assert.False(File.Exists(Path.Combine(Application.StartupPath, "..", "fuera.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub Una_clave_erronea_o_un_dialogo_cancelado_no_tocan_nada()
+        Dim f = Identificarse("otra")
+        Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+        Assert.True(Buscar(Of Panel)(f, "frPidePassword").Visible)
+        Buscar(Of TextBox)(f, "txtClave").Text = "secreta"
+        Responder(Sub(dialogo)
+                      Responder(Sub(mensaje) Pulsar(mensaje, "OK"))
+                      Pulsar(dialogo, "Cancel")
+                  End Sub)
+        Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+        Assert.Equal("Ana", Empleados())
+        Assert.False(File.Exists(Ruta("BaseRestaurarCopiaSeguridad_anterior.accdb")))
+    End Sub
+
+    <Fact>
+    Public Sub Ayuda_abre_su_pagina_y_Cancelar_cierra()
+        ' The page opens through xdg-open, found on PATH: this one writes down what it was asked to open.
+        Dim abierto = Ruta("abierto.txt")
+        File.Delete(abierto)
+        File.WriteAllText(Ruta("xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > '" & abierto & "'" & vbLf)
+        Process.Start("chmod", "+x " & Ruta("xdg-open")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", Application.StartupPath & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Preparar()
+        Dim f = Abrir()
+        Buscar(Of Button)(f, "cmd_Ayuda").PerformClick()
+        For i = 1 To 50
+            If File.Exists(abierto) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(Ruta("ayudas/restaurarcopiadeseguridad.html"), File.ReadAllText(abierto).Trim())
+        Buscar(Of Button)(f, "cmdCancelar").PerformClick()
+        Assert.True(f.IsDisposed)
+    End Sub
+
+End Class

@@ -30,6 +30,22 @@ Public Class PruebasFormulario
     End Sub
 
     <Fact>
+    Public Sub Redimensionar_la_ventana_escala_los_controles()
+        Preparar({"dimensiones", "DISCO", "CPU", 800, 600})
+        Dim f = Abrir()
+        Dim boton = Buscar(Of Button)(f, "cmdAceptar")
+        Dim ancho = boton.Width
+        ' What Mono's X11 driver raises on a window manager's drag: ResizeBegin, the new size, ResizeEnd.
+        Dim evento = Sub(nombre As String) GetType(Form).GetMethod(nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+        evento("OnResizeBegin")
+        f.Size = New Size(1200, 900)
+        evento("OnResizeEnd")
+        Assert.Equal(New Size(1200, 900), f.Size)
+        Assert.InRange(boton.Width, ancho * 1.5 - 2, ancho * 1.5 + 2)
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub Traduce_otro_idioma_y_deja_el_castellano()
         For Each idioma In {"English", "Castellano"}
             Preparar({"opciones", idioma}, {"traducciones", idioma, "Aceptar", "Accept"})

@@ -224,7 +224,9 @@ Public Class frm_Principal
         ' The help file name is the title lowercased without spaces: "Restaurar Copia" looks for
         ' "restaurarcopia.html".
         If File.Exists(Application.StartupPath + "\ayudas\" + LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html") Then
-            Process.Start(IO.Path.Combine(Application.StartupPath, "ayudas", LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html"))
+            ' Mono's Process.Start opens no document on Linux, so there the page is handed to xdg-open.
+            Dim pagina As String = IO.Path.Combine(Application.StartupPath, "ayudas", LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html")
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" + pagina + """") Else Process.Start(pagina)
         End If
     End Sub
 

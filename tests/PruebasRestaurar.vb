@@ -68,14 +68,23 @@ Public Class PruebasRestaurar
 
     <Fact>
     Public Sub Ayuda_abre_su_pagina_si_existe_y_Cancelar_cierra()
-        ' Debian's Mono 6.8 never reaches xdg-open for a document: handing the page to Process.Start
-        ' ends in its Win32Exception, which is how the test sees that the page was found and opened.
+        ' The page opens through xdg-open, found on PATH: this one writes down what it was asked to open.
+        Dim abierto = Ruta("abierto.txt")
+        File.WriteAllText(Ruta("xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> '" & abierto & "'" & vbLf)
+        Process.Start("chmod", "+x " & Ruta("xdg-open")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", Application.StartupPath & ":" & Environment.GetEnvironmentVariable("PATH"))
+        File.Delete(abierto)
         Preparar()
         Dim f = Abrir()
-        Dim ayuda = Buscar(Of Button)(f, "cmd_Ayuda")
-        Assert.IsType(Of ComponentModel.Win32Exception)(Record.Exception(Sub() ayuda.PerformClick()))
+        Buscar(Of Button)(f, "cmd_Ayuda").PerformClick()
         Buscar(Of Label)(f, "lblTitulo").Text = "Sin Ayuda"
-        Assert.Null(Record.Exception(Sub() ayuda.PerformClick()))
+        Buscar(Of Button)(f, "cmd_Ayuda").PerformClick()
+        For i = 1 To 50
+            If File.Exists(abierto) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Threading.Thread.Sleep(300)
+        Assert.Equal({Ruta("ayudas/restaurarcopiadeseguridad.html")}, File.ReadAllLines(abierto))
         Buscar(Of Button)(f, "cmdCancelar").PerformClick()
         Assert.True(f.IsDisposed)
     End Sub

@@ -5,7 +5,7 @@ Public Class ObjetoPanel
     Public Event ClickBoton(ByVal sender As Object, ByVal contenedor As ObjetoPanel)
 
     Public Property Valor As Object
-    Friend boton As New Button With {.Dock = DockStyle.Fill, .FlatStyle = FlatStyle.Flat, .Padding = New Padding(8)}
+    Friend boton As New Button With {.Dock = DockStyle.Fill, .FlatStyle = FlatStyle.Flat}
     Private imagen As New PictureBox With {.Dock = DockStyle.Fill}
     Private etiqueta As New Label With {.Dock = DockStyle.Bottom, .Height = 24}
     Private _colorBoton As Color

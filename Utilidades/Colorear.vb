@@ -13,19 +13,24 @@ Public Class Colorear
             boton = rs.Item("boton")
             letra = rs.Item("letra")
             For i As Integer = 0 To 3
-                If Not IsDBNull(rs.Item("zoom" & (i + 1))) Then zoom(i) = Color.FromArgb(255, Color.FromArgb(rs.Item("zoom" & (i + 1))))
+                If Not IsDBNull(rs.Item("zoom" & (i + 1))) Then zoom(i) = Opaco(rs.Item("zoom" & (i + 1)))
             Next
         End If
     End Sub
 
     Public Sub ColorearFormulario(ByVal formulario As Control)
         For Each c As Control In formulario.Controls
-            If TypeOf c Is Panel AndAlso Not IsDBNull(fondo) Then c.BackColor = Color.FromArgb(255, Color.FromArgb(fondo))
-            If TypeOf c Is Button AndAlso Not IsDBNull(boton) Then c.BackColor = Color.FromArgb(255, Color.FromArgb(boton))
-            If TypeOf c Is Label AndAlso Not IsDBNull(letra) Then c.ForeColor = Color.FromArgb(255, Color.FromArgb(letra))
+            If TypeOf c Is Panel AndAlso Not IsDBNull(fondo) Then c.BackColor = Opaco(fondo)
+            If TypeOf c Is Button AndAlso Not IsDBNull(boton) Then c.BackColor = Opaco(boton)
+            If TypeOf c Is Label AndAlso Not IsDBNull(letra) Then c.ForeColor = Opaco(letra)
             ColorearFormulario(c)
         Next
     End Sub
+
+    ''' <summary>A stored colour, as the form shows it: opaque.</summary>
+    Private Shared Function Opaco(ByVal valor As Object) As Color
+        Return Color.FromArgb(255, Color.FromArgb(valor))
+    End Function
 
     Public Function ObtenercolorZoom1() As Color
         Return zoom(0)

@@ -113,6 +113,7 @@ Public Class frm_Principal
             ' Only the first row of opciones is read; a null idioma keeps Castellano.
             idioma = IIf(IsDBNull(rs.Item("idioma")) = True, "Castellano", rs.Item("idioma"))
         End If
+        rs.Close()
         ' Castellano is the designer text, so no translation is applied.
         If Not idioma = "Castellano" Then
             traductor = New Idiomas
@@ -199,8 +200,8 @@ Public Class frm_Principal
         rs = bd.ConsultaBD("select * from listadostemporal")
         ' With no row in listadostemporal, both values stay empty strings.
         If rs.Read Then
-            disco = rs.Item("list2")
-            procesador = rs.Item("list1")
+            disco = rs.Item("list2").ToString()
+            procesador = rs.Item("list1").ToString()
         End If
         con2.Close()
 
@@ -241,23 +242,25 @@ Public Class frm_Principal
             accion = "CONFIRMAR_USUARIO"
         ElseIf accion = "CONFIRMAR_USUARIO" Then
             ' Tag holds the password of the employee last picked on the touch panel.
-            If txtClave.Tag = txtClave.Text Then
+            If txtClave.Tag IsNot Nothing AndAlso txtClave.Tag = txtClave.Text Then
                 ' The connection is closed here so the database file can be replaced.
                 con.Close()
                 con.Dispose()
-                RestaurarCopiaSeguridad()
-                MsgBox("La copia de seguridad ha sido restaurada con éxito. Necesita reiniciar el programa.", MsgBoxStyle.Information, "Restaurar copia de seguridad")
+                If RestaurarCopiaSeguridad() Then MsgBox("La copia de seguridad ha sido restaurada con éxito. Necesita reiniciar el programa.", MsgBoxStyle.Information, "Restaurar copia de seguridad")
                 Me.Close()
             End If
 
         End If
     End Sub
 
-    Private Sub RestaurarCopiaSeguridad()
+    ''' <summary>
+    ''' True when a database came out of the zip; otherwise the current one is left or put back.
+    ''' </summary>
+    Private Function RestaurarCopiaSeguridad() As Boolean
         Dim archivoZip As String = obtenerZip()
         ' An empty path means the dialog was cancelled; nothing on disk is touched.
         If archivoZip.Length = 0 Then
-            Exit Sub
+            Return False
         End If
         Dim rutaConexionBd As String = pathConexionBD
         Dim path As String = Application.StartupPath
@@ -277,6 +280,8 @@ Public Class frm_Principal
             File.Copy(pathConexionBD, path + "\" + tipo_programa + "_anterior.accdb")
         Catch ex As Exception
             MsgBox("Error al crear el archivo anterior: " + ex.ToString())
+            ' Without the aside copy the current database is not deleted.
+            Return False
         End Try
 
         ' An open OLE DB connection keeps the database file in use, so it must be closed before
@@ -292,7 +297,12 @@ Public Class frm_Principal
             MsgBox("Error al eliminar la base de datos anterior: " + ex.ToString())
         End Try
 
-        zip = Ionic.Zip.ZipFile.Read(archivoZip)
+        Try
+            zip = Ionic.Zip.ZipFile.Read(archivoZip)
+        Catch ex As Exception
+            MsgBox("Error al restaurar copia: " + ex.ToString())
+            zip = New Ionic.Zip.ZipFile()
+        End Try
         ' A failing entry is reported and the loop goes on with the rest.
         For Each zen In zip
             Try
@@ -306,14 +316,15 @@ Public Class frm_Principal
                 MsgBox("Error al restaurar copia: " + ex.ToString())
             End Try
         Next
-        ' The aside copy is put back only when no database came out of the zip and the file from
-        ' ObtenerRutaBDAnterior exists.
-        If Not File.Exists(path + "\" + tipo_programa + ".accdb") And File.Exists(ObtenerRutaBDAnterior()) Then
+        zip.Dispose()
+        ' The aside copy is put back when no database came out of the zip.
+        If Not File.Exists(path + "\" + tipo_programa + ".accdb") And File.Exists(path + "\" + tipo_programa + "_anterior.accdb") Then
             File.Copy(path + "\" + tipo_programa + "_anterior.accdb", pathConexionBD)
             File.Delete(path + "\" + tipo_programa + "_anterior.accdb")
+            Return False
         End If
-
-    End Sub
+        Return True
+    End Function
 
     Private Function EntradaDentroDeCarpeta(ByVal carpeta As String, ByVal nombreEntrada As String) As Boolean
         ' Appending the separator after trimming keeps a sibling folder from passing as inside:
@@ -409,6 +420,7 @@ Public Class frm_Principal
 
             contador += 1
         Loop
+        rsEmpleados.Close()
 
         Me.panelEmpleados.MostrarLista(listaEmpleados)
 

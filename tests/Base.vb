@@ -53,8 +53,8 @@ Module Base
         Return lista
     End Function
 
-    ''' <summary>Answers the next dialog that opens over the form, as a user would.</summary>
-    Public Sub Responder(ByVal accion As Action(Of Form))
+    ''' <summary>Answers the next dialog that opens over the form, as a user would; the timer stays enabled until one opens.</summary>
+    Public Function Responder(ByVal accion As Action(Of Form)) As Timer
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
@@ -66,7 +66,8 @@ Module Base
                                Next
                            End Sub
         t.Start()
-    End Sub
+        Return t
+    End Function
 
     Public Sub Pulsar(ByVal dialogo As Form, ByVal texto As String)
         Todos(Of Button)(dialogo).First(Function(b) b.Text.Replace("&", "") = texto).PerformClick()

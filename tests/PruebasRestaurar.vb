@@ -12,10 +12,30 @@ Public Class PruebasRestaurar
         Assert.False(Buscar(Of Panel)(f, "frInfo").Visible)
         Assert.True(Buscar(Of Panel)(f, "frPidePassword").Visible)
         Assert.Equal(Buscar(Of Panel)(f, "frInfo").Location, Buscar(Of Panel)(f, "frPidePassword").Location)
+        ' Aceptar with nobody picked and no password typed asks for no zip.
+        Dim dialogo = Elegir(Nothing)
+        Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+        Assert.True(dialogo.Enabled)
+        dialogo.Stop()
         Todos(Of Button)(Todos(Of ObjetoPanel)(f).Single()).Single().PerformClick()
         Assert.Equal("Ana Pérez", Buscar(Of Label)(f, "lblNomUsuario").Text)
         Buscar(Of TextBox)(f, "txtClave").Text = clave
         Return f
+    End Function
+
+    Private aviso As Timer
+
+    ''' <summary>Answers the file dialog with this zip, or cancels it for Nothing; aviso then answers the message after it.</summary>
+    Private Function Elegir(ByVal zip As String) As Timer
+        Return Responder(Sub(dialogo)
+                             aviso = Responder(Sub(mensaje) Pulsar(mensaje, "OK"))
+                             If zip Is Nothing Then
+                                 Pulsar(dialogo, "Cancel")
+                             Else
+                                 Todos(Of ComboBox)(dialogo).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = zip
+                                 Pulsar(dialogo, "Open")
+                             End If
+                         End Sub)
     End Function
 
     Private Function Empleados() As String
@@ -39,12 +59,9 @@ Public Class PruebasRestaurar
             Next
         End Using
         Dim f = Identificarse("secreta")
-        Responder(Sub(dialogo)
-                      Todos(Of ComboBox)(dialogo).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = zip
-                      Responder(Sub(mensaje) Pulsar(mensaje, "OK"))
-                      Pulsar(dialogo, "Open")
-                  End Sub)
+        Elegir(zip)
         Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+        Assert.False(aviso.Enabled)
         Assert.True(f.IsDisposed)
         Assert.Equal("Restaurado", Empleados())
         Assert.True(File.Exists(Ruta("BaseRestaurarCopiaSeguridad_anterior.accdb")))
@@ -52,18 +69,31 @@ Public Class PruebasRestaurar
     End Sub
 
     <Fact>
-    Public Sub Una_clave_erronea_o_un_dialogo_cancelado_no_tocan_nada()
+    Public Sub Una_clave_erronea_un_dialogo_cancelado_o_una_copia_sin_base_no_tocan_nada()
         Dim f = Identificarse("otra")
         Buscar(Of Button)(f, "cmdAceptar").PerformClick()
         Assert.True(Buscar(Of Panel)(f, "frPidePassword").Visible)
         Buscar(Of TextBox)(f, "txtClave").Text = "secreta"
-        Responder(Sub(dialogo)
-                      Responder(Sub(mensaje) Pulsar(mensaje, "OK"))
-                      Pulsar(dialogo, "Cancel")
-                  End Sub)
+        Elegir(Nothing)
         Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+        ' Nothing was restored, so no success message came.
+        Assert.True(aviso.Enabled)
+        aviso.Stop()
         Assert.Equal("Ana", Empleados())
         Assert.False(File.Exists(Ruta("BaseRestaurarCopiaSeguridad_anterior.accdb")))
+        ' A zip without the database, or a damaged one, puts the current database back.
+        Using archivo As New ZipArchive(File.Create(Ruta("otro.zip")), ZipArchiveMode.Create)
+            archivo.CreateEntry("otro.txt")
+        End Using
+        File.WriteAllText(Ruta("rota.zip"), "no es un zip")
+        For Each zip In {Ruta("otro.zip"), Ruta("rota.zip")}
+            f = Identificarse("secreta")
+            Elegir(zip)
+            Buscar(Of Button)(f, "cmdAceptar").PerformClick()
+            aviso.Stop()
+            Assert.Equal("Ana", Empleados())
+            Assert.False(File.Exists(Ruta("BaseRestaurarCopiaSeguridad_anterior.accdb")))
+        Next
     End Sub
 
     <Fact>

@@ -89,6 +89,10 @@ Namespace System.Data.OleDb
             Return _rs.Read()
         End Function
 
+        Public Sub Close()
+            _rs.Close()
+        End Sub
+
         ''' <summary>The column is found whatever its case; a null comes back as DBNull.</summary>
         Default Public ReadOnly Property Item(ByVal nombre As String) As Object
             Get

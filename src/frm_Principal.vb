@@ -56,12 +56,10 @@ Public Class frm_Principal
 
 
     Public Function obtenerNombreBD() As String
-        Dim NomBD As String = ""
         ' The database name is the file name up to the first dot, uppercased: "Caja.accdb" gives
         ' "CAJA".
         Dim txt() As String = Split(IO.Path.GetFileName(con.DataSource), ".")
-        NomBD = txt(0)
-        Return UCase(NomBD)
+        Return UCase(txt(0))
     End Function
 
 
@@ -262,7 +260,6 @@ Public Class frm_Principal
         If archivoZip.Length = 0 Then
             Return False
         End If
-        Dim rutaConexionBd As String = pathConexionBD
         Dim path As String = Application.StartupPath
         Dim zip As Ionic.Zip.ZipFile
         Dim zen As Ionic.Zip.ZipEntry
@@ -292,7 +289,7 @@ Public Class frm_Principal
         Try
             ' If this delete fails, extraction still overwrites the file because of
             ' OverwriteSilently.
-            File.Delete(rutaConexionBd)
+            File.Delete(pathConexionBD)
         Catch ex As Exception
             MsgBox("Error al eliminar la base de datos anterior: " + ex.ToString())
         End Try
@@ -427,9 +424,7 @@ Public Class frm_Principal
     End Sub
 
     Private Sub objPanel_Empleado_ClickBoton(ByVal sender As System.Object, ByVal contenedor As ObjetoPanel) Handles objPanel_Empleado.ClickBoton
-        Dim _ObjetoPanel As New ObjetoPanel
-        _ObjetoPanel = contenedor
-        Dim empleadoSel As frm_Principal.Empleado = _ObjetoPanel.Valor
+        Dim empleadoSel As frm_Principal.Empleado = contenedor.Valor
         lblNomUsuario.Text = empleadoSel.nombre & " " & empleadoSel.apellidos
         lblNomUsuario.Tag = empleadoSel.codigo
 

@@ -262,7 +262,7 @@ Public Class frm_Principal
         End If
         Dim path As String = Application.StartupPath
         Dim zip As Ionic.Zip.ZipFile
-        Dim zen As Ionic.Zip.ZipEntry
+        Dim entrada As Ionic.Zip.ZipEntry
         Try
             ' The old aside copy is removed first because File.Copy without overwrite throws if
             ' the target already exists.
@@ -301,13 +301,13 @@ Public Class frm_Principal
             zip = New Ionic.Zip.ZipFile()
         End Try
         ' A failing entry is reported and the loop goes on with the rest.
-        For Each zen In zip
+        For Each entrada In zip
             Try
 
                 ' Entries whose path leaves the startup folder, through ".." or a rooted name, are
                 ' skipped without a message.
-                If EntradaDentroDeCarpeta(path, zen.FileName) Then
-                    zen.Extract(path, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
+                If EntradaDentroDeCarpeta(path, entrada.FileName) Then
+                    entrada.Extract(path, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
                 End If
             Catch ex As Exception
                 MsgBox("Error al restaurar copia: " + ex.ToString())

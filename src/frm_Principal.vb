@@ -222,9 +222,9 @@ Public Class frm_Principal
     Private Sub cmd_Ayuda_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Ayuda.Click
         ' The help file name is the title lowercased without spaces: "Restaurar Copia" looks for
         ' "restaurarcopia.html".
-        If File.Exists(Application.StartupPath + "\ayudas\" + LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html") Then
+        Dim pagina As String = IO.Path.Combine(Application.StartupPath, "ayudas", LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html")
+        If File.Exists(pagina) Then
             ' Mono's Process.Start opens no document on Linux, so there the page is handed to xdg-open.
-            Dim pagina As String = IO.Path.Combine(Application.StartupPath, "ayudas", LCase(Replace(Me.lblTitulo.Text, " ", "")) + ".html")
             If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" + pagina + """") Else Process.Start(pagina)
         End If
     End Sub
